@@ -114,7 +114,7 @@ namespace CDO
     /// own top-level body part.
     /// </summary>
     [ClassInterface(ClassInterfaceType.None), ComImport, Guid("CD000001-8B95-11D1-82DB-00C04FB1625D"), TypeLibType((short) 2)]
-    public class MessageClass : IMessage, Message, IDataSource, IBodyPart
+    public partial class MessageClass : IMessage, Message, IDataSource, IBodyPart
     {
         /// <summary>
         /// Property-put for Configuration, at a different DispId than on the item class, so the two

@@ -8,7 +8,7 @@ namespace CDO
     /// the interface list must match the registered component.
     /// </summary>
     [ComImport, Guid("CD000107-8B95-11D1-82DB-00C04FB1625D"), ClassInterface(ClassInterfaceType.None), TypeLibType(TypeLibTypeFlags.FCanCreate)]
-    public class PersonClass : IPerson, Person, IMailbox, IDataSource
+    public partial class PersonClass : IPerson, Person, IMailbox, IDataSource
     {
         /// <summary>
         /// SpecialName marks this as a property put accessor, so the Configuration object is passed
