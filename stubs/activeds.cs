@@ -24,7 +24,7 @@ namespace interop.activeds
 namespace Stubs
 {
     /// <summary>A directory entry as ADSI hands it out: Get and Put work on a copy that SetInfo writes back.</summary>
-    public class DirectoryObject : interop.activeds.IADs
+    public partial class DirectoryObject : interop.activeds.IADs
     {
         protected DirectoryEntry Entry;
         public DirectoryObject(DirectoryEntry entry) { Entry = entry; }
