@@ -90,6 +90,18 @@ namespace ADODB
         public string ParentURL => Item.ParentUrl;
         public void Close() { Item = null; fields = null; }
 
+        /// <summary>Moves the item (this record's when Source is empty) into Destination's folder, which must exist.</summary>
+        public string MoveRecord(string Source = "", string Destination = "", string UserName = "", string Password = "",
+            MoveRecordOptionsEnum Options = MoveRecordOptionsEnum.adMoveUnspecified, bool Async = false)
+        {
+            var from = Source == "" ? Item : StoreItem.Open(Source, true);
+            var to = StoreItem.Open(Destination, false);
+            if (to.Exists) throw Home.Fail("The item already exists: " + Destination);
+            if (from.IsFolder) System.IO.Directory.Move(from.FilePath, to.FilePath); else File.Move(from.FilePath, to.FilePath);
+            if (Source == "") Open(Destination);
+            return Destination;
+        }
+
         public void DeleteRecord(string Source = "", bool Async = false)
         {
             if (Source == "") { Item.Delete(); Close(); }

@@ -105,16 +105,19 @@ namespace Stubs
         public string Get(string field)
         {
             string name = HeaderName(field);
-            if (name.Equals(HeaderBlock, StringComparison.OrdinalIgnoreCase)) return HeaderText;
+            if (name.Equals(HeaderBlock, StringComparison.OrdinalIgnoreCase)) return HeaderText + "\r\n";
             foreach (var h in Headers)
                 if (h.Key.Equals(name, StringComparison.OrdinalIgnoreCase)) return h.Value;
+            // A message without these lines: its content class, and the time the store took it in.
+            if (name.Equals("contentclass", StringComparison.OrdinalIgnoreCase) && !IsFolder) return "urn:content-classes:message";
+            if (field.Equals("urn:schemas:mailheader:date", StringComparison.OrdinalIgnoreCase) && File.Exists(FilePath)) return File.GetLastWriteTimeUtc(FilePath).ToString("r");
             return null;
         }
 
         public void Set(string field, string value)
         {
             string name = HeaderName(field);
-            if (name.Equals(HeaderBlock, StringComparison.OrdinalIgnoreCase)) { ParseHeaders(value ?? ""); return; }
+            if (name.Equals(HeaderBlock, StringComparison.OrdinalIgnoreCase)) { Headers.Clear(); ParseHeaders(value ?? ""); return; }
             int i = Headers.FindIndex(h => h.Key.Equals(name, StringComparison.OrdinalIgnoreCase));
             if (value == null) { if (i >= 0) Headers.RemoveAt(i); return; }
             if (i >= 0) Headers[i] = new KeyValuePair<string, string>(Headers[i].Key, value);

@@ -240,7 +240,7 @@ Friend Module EventHandlerModule
         'open, destroy registry stuff
 
         RegKey = _
-          Registry.LocalMachine.OpenSubKey("Software").OpenSubKey("Example Vendor").OpenSubKey("SpamKiller ESB", True)
+          Registry.LocalMachine.OpenSubKey("Software").OpenSubKey("Network Associates").OpenSubKey("SpamKiller ESB", True)
 
         'open keys for preferences
         regMoveToUser = CType(RegKey.GetValue("move_to_user", 5), Integer)
@@ -357,7 +357,7 @@ Friend Module EventHandlerModule
 
         ReDim spamClientResetList(spamdPoolSize)
 
-        rulesLocation = CType(RegKey.GetValue("RulesPath", "C:\program files\Example Vendor\SpamKiller ESB\rules"), String)
+        rulesLocation = CType(RegKey.GetValue("RulesPath", "C:\program files\Network Associates\SpamKiller ESB\rules"), String)
         debugLocation = ""
         ' An engine log path is passed only when log_level is not 1.
         If RegKey.GetValue(LOG_KEY, 1) <> 1 Then
