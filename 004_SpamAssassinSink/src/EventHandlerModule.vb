@@ -709,7 +709,7 @@ Friend Module EventHandlerModule
         ' line. The transport headers must contain a CRLF CRLF; without one, idx is -1 and Insert
         ' throws.
         idx = oldmsg.ToLower.LastIndexOf(vbCrLf & vbCrLf)
-        newstring = oldmsg.Insert(idx, header & ": " & val & vbCrLf)
+        newstring = oldmsg.Insert(idx, vbCrLf & header & ": " & val)
         recitem.Fields.Item("http://schemas.microsoft.com/mapi/proptag/x007d001E").Value = newstring
     End Sub
 

@@ -24,6 +24,8 @@ Public Class SinkTests
             "member: CN=Bob Baker," & Users & vbLf)
         Key.SetValue("log_level", 5)
         File.Delete(LogFile)
+        ' The spam client keeps the rules path it started with; the users' prefs start empty.
+        If Directory.Exists(UsersPrefs) Then Directory.Delete(UsersPrefs, True)
         ' A fresh store is a fresh server: nobody's contacts are imported yet.
         EventHandlerModule.ContactsImportedUsers.Clear()
     End Sub
@@ -31,6 +33,12 @@ Public Class SinkTests
     Private ReadOnly Property LogFile As String
         Get
             Return Path.Combine(Key.GetValue("InstallPath"), "StoreSink.log")
+        End Get
+    End Property
+
+    Private ReadOnly Property UsersPrefs As String
+        Get
+            Return Path.Combine(Key.GetValue("RulesPath"), "users")
         End Get
     End Property
 
@@ -62,7 +70,7 @@ Public Class SinkTests
     End Function
 
     Private Function Prefs(ByVal user As String) As String
-        Dim file As String = Path.Combine(Home, "rules/users", user, "user_prefs")
+        Dim file As String = Path.Combine(UsersPrefs, user, "user_prefs")
         Return If(IO.File.Exists(file), IO.File.ReadAllText(file), "")
     End Function
 
@@ -112,9 +120,9 @@ Public Class SinkTests
         SaveBehindTheCheck(url)
         Assert.False(File.Exists(Stubs.StoreItem.PathOf(url)))
         Dim junk As String = Assert.Single(Items("alice/Junk Mail"))
-        Assert.Contains("X-Spam-Checker-Version: ", junk)
-        Assert.Contains("X-SpamReport: ", junk)
-        Assert.Contains("X-Spam-Level: *****", junk)
+        Assert.Contains(vbCrLf & "X-Spam-Checker-Version: ", junk)
+        Assert.Contains(vbCrLf & "X-SpamReport: ", junk)
+        Assert.Contains(vbCrLf & "X-Spam-Level: *****", junk)
         Assert.Contains("Subject: Offer" & vbCrLf, junk)
         Assert.Equal(processed + 1, Stat("mails_processed"))
         Assert.Equal(moved + 1, Stat("moved_to_user"))
@@ -133,7 +141,7 @@ Public Class SinkTests
         Assert.False(File.Exists(Stubs.StoreItem.PathOf(url)))
         Assert.Empty(Items("alice/Junk Mail"))
         Dim junk As String = Assert.Single(Items("../Public Folders/Junk Mail"))
-        Assert.Contains("X-Spam-Checker-Version: ", junk)
+        Assert.Contains(vbCrLf & "X-Spam-Checker-Version: ", junk)
         Assert.Equal(moved + 1, Stat("moved_to_system"))
     End Sub
 
@@ -157,7 +165,7 @@ Public Class SinkTests
         Dim url As String = Lay("alice/Inbox", "lunch.eml", Message("Lunch", "Shall we meet at noon?"))
         SaveBehindTheCheck(url)
         Dim text As String = Item(url)
-        Assert.Contains("X-Spam-Checker-Version: ", text)
+        Assert.Contains(vbCrLf & "X-Spam-Checker-Version: ", text)
         Assert.Contains("Subject: Lunch" & vbCrLf, text)
         Assert.EndsWith(vbCrLf & vbCrLf & "Shall we meet at noon?" & vbCrLf, text)
         Assert.Empty(Items("alice/Junk Mail"))
@@ -197,8 +205,8 @@ Public Class SinkTests
 
     <Fact>
     Public Sub AContactSavedInContactsSwapsItsAddressAndOneMovedOutTakesItsAddressesOut()
-        Directory.CreateDirectory(Path.Combine(Home, "rules/users/alice"))
-        File.WriteAllText(Path.Combine(Home, "rules/users/alice/user_prefs"), "whitelist_from old@partner.example" & vbLf)
+        Directory.CreateDirectory(Path.Combine(UsersPrefs, "alice"))
+        File.WriteAllText(Path.Combine(UsersPrefs, "alice/user_prefs"), "whitelist_from old@partner.example" & vbLf)
         Dim url As String = Lay("alice/Contacts", "dave.eml", "contentclass: urn:content-classes:person" & vbCrLf &
             "email1: new@partner.example" & vbCrLf & "SPAMASSASSIN_ENT_CONTACT_EMAIL1: old@partner.example" & vbCrLf & vbCrLf)
         SaveBehindTheCheck(url)
