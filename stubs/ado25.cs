@@ -11,6 +11,8 @@ namespace interop.ado25
     public class Fields : ADODB.Fields
     {
         public Fields(StoreItem item) : base(item) { }
+        /// <summary>A CDO object's Update commits to the object; its data source's Save writes the item.</summary>
+        public new void Update() { }
     }
 
     public class Stream

@@ -129,19 +129,22 @@ Public Class SinkTests
     End Sub
 
     <Fact>
-    Public Sub WithMoveToSystemASpammyMessageGoesToThePublicJunkFolder()
+    Public Sub WithMoveToSystemASpammyMessageGoesTaggedToThePublicJunkFolder()
         Dim moved As Integer = Stat("moved_to_system")
         Dim url As String = Lay("alice/Inbox", "offer.eml", Message("Offer", Gtube))
         EventHandlerModule.regMoveToSystem = 10
+        EventHandlerModule.regRewriteSubject = 1
         Try
             SaveBehindTheCheck(url)
         Finally
             EventHandlerModule.regMoveToSystem = 0
+            EventHandlerModule.regRewriteSubject = 0
         End Try
         Assert.False(File.Exists(Stubs.StoreItem.PathOf(url)))
         Assert.Empty(Items("alice/Junk Mail"))
         Dim junk As String = Assert.Single(Items("../Public Folders/Junk Mail"))
         Assert.Contains(vbCrLf & "X-Spam-Checker-Version: ", junk)
+        Assert.Contains(vbCrLf & "Subject: ***SPAM***Offer" & vbCrLf, junk)
         Assert.Equal(moved + 1, Stat("moved_to_system"))
     End Sub
 
