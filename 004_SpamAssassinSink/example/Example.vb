@@ -6,7 +6,7 @@
 Module Example
     Sub Main(ByVal args() As String)
         Dim url As String = "file://./backofficestorage/example.com/MBX/" & args(0) & "/Inbox/" & IO.Path.GetFileName(args(1))
-        IO.File.Copy(args(1), Stubs.StoreItem.PathOf(url))
+        IO.File.Copy(args(1), Stubs.StoreItem.PathOf(url), True)
         Console.WriteLine("Saved " & url)
 
         Dim sink As interop.exoledb.IExStoreSyncEvents = CreateObject("SpamAssassinEnterprise.NewMailSink")
