@@ -24,7 +24,7 @@ Public Class ConfigForm
     Private Const DEFAULT_MOVED_TO_SYSTEM_STAT As Integer = 0
     Private Const DEFAULT_MOVED_TO_USER_STAT As Integer = 0
 
-    Private Const DEFAULT_RULES_PATH As String = "C:\Program Files\TorneRa\SpamKiller ESB\rules"
+    Private Const DEFAULT_RULES_PATH As String = "C:\Program Files\Network Associates\SpamKiller ESB\rules"
 
     Private SystemJunkFolder As String
 
@@ -35,7 +35,7 @@ Public Class ConfigForm
 
     Dim spamc As SpamClient = New SpamClientClass
     ' the registry key that holds everything
-    Dim RegKey As RegistryKey = Registry.LocalMachine.OpenSubKey("Software").OpenSubKey("TorneRa").OpenSubKey("SpamKiller ESB", True)
+    Dim RegKey As RegistryKey = Registry.LocalMachine.OpenSubKey("Software").OpenSubKey("Network Associates").OpenSubKey("SpamKiller ESB", True)
 
     Dim enabledRules As New ArrayList
     Dim disabledRules As New ArrayList

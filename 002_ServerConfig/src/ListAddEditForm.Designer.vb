@@ -63,6 +63,8 @@ Partial Class ListAddEditForm
         '
         'SaveButton
         '
+        ' Ends the dialog by its result too: under Mono, a dialog ended by Hide alone leaves the window behind it disabled.
+        Me.SaveButton.DialogResult = System.Windows.Forms.DialogResult.OK
         Me.SaveButton.Location = New System.Drawing.Point(39, 128)
         Me.SaveButton.Name = "SaveButton"
         Me.SaveButton.TabIndex = 2

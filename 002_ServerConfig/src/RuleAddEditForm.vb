@@ -68,6 +68,8 @@ Public Class RuleAddEditForm
         End If
 
         ' Hides instead of closing, so the entered values stay readable; Cancelled stays False.
+        ' The result ends the dialog too: under Mono, a dialog ended by Hide alone leaves the window behind it disabled.
+        Me.DialogResult = DialogResult.OK
         Me.Hide()
     End Sub
 
