@@ -51,9 +51,10 @@ namespace CDOEXM
     }
     public class StorageGroupClass : StorageGroup { }
 
-    public class MailboxStoreDB : ExchangeObject { }
-    public class MailboxStoreDBClass : MailboxStoreDB { }
+    // New of the interop type makes its coclass, which InitGuids casts to: here the type derives from it.
+    public class MailboxStoreDBClass : ExchangeObject { }
+    public class MailboxStoreDB : MailboxStoreDBClass { }
 
-    public class PublicStoreDB : ExchangeObject { }
-    public class PublicStoreDBClass : PublicStoreDB { }
+    public class PublicStoreDBClass : ExchangeObject { }
+    public class PublicStoreDB : PublicStoreDBClass { }
 }

@@ -21,7 +21,7 @@ namespace interop.comadmin
         public object this[string bstrPropName]
         {
             get => Values.TryGetValue(bstrPropName, out var v) ? v : null;
-            set => Values[bstrPropName] = value;
+            set => Values[bstrPropName] = value is Enum ? Convert.ToInt32(value) : value;
         }
 
         public object Name => this["Name"];
