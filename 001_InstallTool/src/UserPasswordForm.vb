@@ -21,6 +21,7 @@ Public Class UserPasswordForm
         user = UsernameText.Text
         pass = PasswordText.Text
         domain = DomainText.Text
+        Dispose()
 
         ' Cancel clears the username, so an empty user is how cancellation reaches the caller.
         If user = "" Then
