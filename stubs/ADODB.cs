@@ -29,7 +29,7 @@ namespace ADODB
             if (ConnectionString != "") this.ConnectionString = ConnectionString;
             if (this.ConnectionString.StartsWith(StoreItem.Prefix, StringComparison.OrdinalIgnoreCase))
             {
-                if (!File.Exists(StoreItem.PathOf(this.ConnectionString)) && !System.IO.Directory.Exists(StoreItem.PathOf(this.ConnectionString)))
+                if (!new StoreItem(this.ConnectionString).Exists)
                     throw Home.Fail("The store path does not exist: " + this.ConnectionString);
                 if (Provider == "") Provider = "exoledb.datasource";
             }

@@ -59,7 +59,7 @@ namespace Stubs
         public static StoreItem Open(string url, bool mustExist)
         {
             var item = new StoreItem(url);
-            if (!Directory.Exists(System.IO.Path.GetDirectoryName(item.FilePath))) throw Home.Fail("The folder does not exist: " + url);
+            item.RequireFolder();
             if (item.Exists) item.Load();
             else if (mustExist) throw Home.Fail("Object or data matching the name could not be found: " + url);
             return item;
@@ -126,15 +126,21 @@ namespace Stubs
 
         public string Text => HeaderText + "\r\n" + Body;
 
-        public void Save()
+        /// <summary>Fails, as the server does, where the item's folder does not exist.</summary>
+        void RequireFolder()
         {
             if (!Directory.Exists(System.IO.Path.GetDirectoryName(FilePath))) throw Home.Fail("The folder does not exist: " + Url);
+        }
+
+        public void Save()
+        {
+            RequireFolder();
             File.WriteAllText(DataFile, Text);
         }
 
         public void CreateFolder()
         {
-            if (!Directory.Exists(System.IO.Path.GetDirectoryName(FilePath))) throw Home.Fail("The folder does not exist: " + Url);
+            RequireFolder();
             Directory.CreateDirectory(FilePath);
         }
 
