@@ -540,8 +540,8 @@ Public Class ConfigForm
 
             dialog.ShowDialog()
 
-            ' in that case we got an actual new rule
-            If dialog.RuleName.Text <> "" Then
+            ' in that case the rule was saved, not cancelled
+            If Not dialog.Cancelled Then
 
                 listitem.SubItems(1).Text = dialog.RuleDescription.Text
                 ' Fastbody rows keep their class text because the dialog's class list has no

@@ -130,6 +130,27 @@ Public Class ConfigFormTests
     End Sub
 
     <Fact>
+    Public Sub AnEditedRuleIsSavedAndACancelledEditLeavesItAsItWas()
+        IO.File.WriteAllText(Path.Combine(Rules, "rules.cf"), "body MY_OFFER /special offer/" & vbLf & "describe MY_OFFER Offers" & vbLf & "score MY_OFFER 2.5" & vbLf)
+        Dim form As ConfigForm = Open()
+        form.TabControl.SelectedTab = form.RulesTab
+        For Each save As Boolean In {True, False}
+            Row(form, "MY_OFFER").Selected = True
+            Answering(Sub() form.EditRuleButton.PerformClick(),
+                      Sub(dialog)
+                          With CType(dialog, RuleAddEditForm)
+                              .RuleDescription.Text = If(save, "Saved", "Changed then cancelled")
+                              .RuleScore.Value = If(save, 3, 9)
+                              If save Then .SaveButton.PerformClick() Else .CancelMeButton.PerformClick()
+                          End With
+                      End Sub)
+            form.ApplyButton.PerformClick()
+            Assert.Contains("describe MY_OFFER Saved", Text("rules", "rules.cf"))
+            Assert.Contains("score MY_OFFER 3", Text("rules", "rules.cf"))
+        Next
+    End Sub
+
+    <Fact>
     Public Sub AnAddressWithAnInnerSpaceIsRefusedAnEmptyOneAddsNothingAndCancelSavesNothing()
         Dim form As ConfigForm = Open()
         form.TabControl.SelectedTab = form.BlackListTab
