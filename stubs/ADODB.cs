@@ -207,8 +207,7 @@ namespace ADODB
         public static Func<DirectoryEntry, bool> Parse(string text)
         {
             int i = 0;
-            var f = One(text, ref i);
-            return f;
+            return One(text, ref i);
         }
 
         static Func<DirectoryEntry, bool> One(string t, ref int i)

@@ -1,4 +1,4 @@
-// Stand-in state: where the servers' data lives ($STUBS_HOME), the Exchange store's items, and the directory.
+// Stand-in state: where the servers' data lives ($STUBS_HOME), its files of tab-separated rows, and the Exchange store's items.
 using System;
 using System.Collections.Generic;
 using System.IO;
@@ -16,6 +16,10 @@ namespace Stubs
             if (string.IsNullOrEmpty(home)) throw new InvalidOperationException("STUBS_HOME is not set: source stubs/env");
             return System.IO.Path.Combine(new[] { home }.Concat(parts).ToArray());
         }
+
+        /// <summary>A stand-in's file under $STUBS_HOME that holds one row a line, its values tab-separated.</summary>
+        public static List<string[]> ReadRows(string file) => File.ReadAllLines(Path(file)).Where(l => l.Trim() != "").Select(l => l.Split('\t')).ToList();
+        public static void WriteRows(string file, IEnumerable<string[]> rows) => File.WriteAllLines(Path(file), rows.Select(l => string.Join("\t", l)));
 
         public static Exception Fail(string what) => new System.Runtime.InteropServices.COMException(what, unchecked((int)0x80004005));
     }

@@ -34,14 +34,11 @@ namespace interop.comadmin
         List<COMAdminCatalogObject> items = new List<COMAdminCatalogObject>();
         internal COMAdminCatalogCollection(string name, string parent) { this.name = name; this.parent = parent; }
 
-        static string FilePath => Home.Path("complus");
-
         internal static List<COMAdminCatalogObject> Load()
         {
-            if (!File.Exists(FilePath)) return new List<COMAdminCatalogObject>();
-            return File.ReadAllLines(FilePath).Where(l => l.Trim() != "").Select(l =>
+            if (!File.Exists(Home.Path("complus"))) return new List<COMAdminCatalogObject>();
+            return Home.ReadRows("complus").Select(parts =>
             {
-                var parts = l.Split('\t');
                 var o = new COMAdminCatalogObject { Collection = parts[0], Parent = parts[1] };
                 foreach (var p in parts.Skip(2)) o.Values[p.Substring(0, p.IndexOf('='))] = p.Substring(p.IndexOf('=') + 1);
                 return o;
@@ -64,10 +61,11 @@ namespace interop.comadmin
 
         public int SaveChanges()
         {
-            var others = Load().Where(o => !(o.Collection == name && o.Parent == parent));
-            var removed = Load().Where(o => o.Collection == name && o.Parent == parent && !items.Any(i => Equals(i["ID"], o["ID"]))).Select(o => (string)o["ID"]).ToList();
+            var all = Load();
+            var others = all.Where(o => !(o.Collection == name && o.Parent == parent));
+            var removed = all.Where(o => o.Collection == name && o.Parent == parent && !items.Any(i => Equals(i["ID"], o["ID"]))).Select(o => (string)o["ID"]).ToList();
             var kept = others.Where(o => !removed.Contains(o.Parent)).Concat(items);
-            File.WriteAllLines(FilePath, kept.Select(o => o.Collection + "\t" + o.Parent + "\t" + string.Join("\t", o.Values.Select(v => v.Key + "=" + Convert.ToString(v.Value)))));
+            Home.WriteRows("complus", kept.Select(o => new[] { o.Collection, o.Parent }.Concat(o.Values.Select(v => v.Key + "=" + Convert.ToString(v.Value))).ToArray()));
             return items.Count;
         }
 

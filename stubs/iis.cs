@@ -3,7 +3,6 @@
 // follows "IIS://localhost/" (W3SVC/1/Root/spamkiller is site 1's spamkiller virtual directory).
 using System;
 using System.Collections.Generic;
-using System.IO;
 using System.Linq;
 
 namespace Stubs
@@ -15,8 +14,7 @@ namespace Stubs
         readonly Dictionary<string, string> values = new Dictionary<string, string>(StringComparer.OrdinalIgnoreCase);
         MetabaseKey(string path, string keyType) { this.path = path; this.keyType = keyType; }
 
-        static string FilePath => Home.Path("metabase");
-        static List<string[]> Load() => File.ReadAllLines(FilePath).Where(l => l.Trim() != "").Select(l => l.Split('\t')).ToList();
+        static List<string[]> Load() => Home.ReadRows("metabase");
         static string[] Line(List<string[]> all, string path) => all.FirstOrDefault(l => l[0].Equals(path, StringComparison.OrdinalIgnoreCase));
 
         public static MetabaseKey Open(string url)
@@ -52,6 +50,6 @@ namespace Stubs
             Store(all);
         }
 
-        static void Store(List<string[]> all) => File.WriteAllLines(FilePath, all.Select(l => string.Join("\t", l)));
+        static void Store(List<string[]> all) => Home.WriteRows("metabase", all);
     }
 }

@@ -3,7 +3,6 @@
 using System;
 using System.Collections;
 using System.Collections.Generic;
-using System.IO;
 using System.Linq;
 using Stubs;
 
@@ -84,12 +83,11 @@ namespace interop.seolib
 
     class SmtpBindings : IEventBindings
     {
-        static string FilePath => Home.Path("smtpbindings");
         readonly bool onArrival;
         internal SmtpBindings(bool onArrival) { this.onArrival = onArrival; }
 
-        internal static List<string[]> Load() => File.ReadAllLines(FilePath).Where(l => l.Trim() != "").Select(l => l.Split('\t')).ToList();
-        internal static void Store(List<string[]> all) => File.WriteAllLines(FilePath, all.Select(l => string.Join("\t", l)));
+        internal static List<string[]> Load() => Home.ReadRows("smtpbindings");
+        internal static void Store(List<string[]> all) => Home.WriteRows("smtpbindings", all);
 
         List<SmtpBinding> All => onArrival ? Load().Select(l => new SmtpBinding { Line = l }).ToList() : new List<SmtpBinding>();
         public int Count => All.Count;
