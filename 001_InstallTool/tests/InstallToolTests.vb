@@ -3,7 +3,6 @@ Imports Xunit
 
 ''' <summary>Runs InstallTool.exe as the installer does, as a child mono process on a fresh $STUBS_HOME.</summary>
 Public Class InstallToolTests
-    Private Const StoreEvents As String = "store/ADMIN/example.com/MBX/SystemMailbox{3F2B8C61-5D4E-4A7B-9C1D-2E6F8A0B4C17}/StoreEvents/GlobalEvents"
     Private Const Users As String = "CN=Users,DC=corp,DC=example,DC=com"
     Private ReadOnly Home As String = StubsHome.Fresh()
 

@@ -11,7 +11,6 @@ Imports Xunit
 Public Class ConfigFormTests
     Implements IDisposable
 
-    Private Const StoreEvents As String = "store/ADMIN/example.com/MBX/SystemMailbox{3F2B8C61-5D4E-4A7B-9C1D-2E6F8A0B4C17}/StoreEvents/GlobalEvents"
     Private ReadOnly Home As String = StubsHome.Fresh()
     Private ReadOnly Rules As String = Path.Combine(Home, "rules")
     Private ReadOnly Key As RegistryKey
@@ -27,7 +26,7 @@ Public Class ConfigFormTests
         Key.SetValue("RulesPath", Rules)
         Key.SetValue("SAEngineVersion", "4.0.1")
         Key.SetValue("EmailDomain", "example.com")
-        Register(True)
+        Register(Home, True)
         IO.File.WriteAllText(Path.Combine(Home, "complus"), "Applications" & vbTab & vbTab & "Name=SpamKiller ESB" & vbTab & "ID={0A1B2C3D-0000-0000-0000-000000000001}" & vbLf)
     End Sub
 
@@ -35,11 +34,6 @@ Public Class ConfigFormTests
         For Each form As Form In Application.OpenForms.Cast(Of Form)().ToList()
             form.Close()
         Next
-    End Sub
-
-    Private Sub Register(ByVal enabled As Boolean)
-        IO.File.WriteAllText(Path.Combine(Home, StoreEvents, "SpamKillerNewMailEvent"),
-            "contentclass: urn:content-class:storeeventreg" & vbCrLf & "Enabled: " & enabled & vbCrLf & vbCrLf)
     End Sub
 
     Private Function Text(ByVal ParamArray parts() As String) As String
@@ -102,7 +96,7 @@ Public Class ConfigFormTests
         Key.SetValue("move_to_user", 0)
         Key.SetValue("move_to_system", 20)
         Key.SetValue("spams_found_stat", 7)
-        Register(False)
+        Register(Home, False)
 
         Dim form As ConfigForm = Open()
         Assert.False(Row(form, "GTUBE").Checked)

@@ -18,6 +18,9 @@ Public Module StubsHome
         Return dir
     End Function
 
+    ''' <summary>The store's folder of the seed's global event registrations.</summary>
+    Public Const StoreEvents As String = "store/ADMIN/example.com/MBX/SystemMailbox{3F2B8C61-5D4E-4A7B-9C1D-2E6F8A0B4C17}/StoreEvents/GlobalEvents"
+
     Private Registry As String
 
     Public Function Fresh() As String
@@ -32,4 +35,10 @@ Public Module StubsHome
         End If
         Return home
     End Function
+
+    ''' <summary>The new-mail registration the installer makes, on or off.</summary>
+    Public Sub Register(ByVal home As String, ByVal enabled As Boolean)
+        File.WriteAllText(Path.Combine(home, StoreEvents, "SpamKillerNewMailEvent"),
+            "contentclass: urn:content-class:storeeventreg" & vbCrLf & "Enabled: " & enabled & vbCrLf & vbCrLf)
+    End Sub
 End Module
