@@ -32,7 +32,8 @@ Module InstallTool
             Dim lengthApps As Integer
             Dim app As COMAdmin.COMAdminCatalogObject
 
-            For lengthApps = 0 To applications.Count - 1
+            ' Walked from the end, so a removal shifts no entry that is still to be seen.
+            For lengthApps = applications.Count - 1 To 0 Step -1
                 app = applications.Item(lengthApps)
                 ' COM+ refuses to remove an application whose Deleteable is false, so the flag is
                 ' set and saved before Remove.
@@ -316,8 +317,8 @@ Module InstallTool
 
     ''' <summary>
     ''' Each store tries three domains in turn: the current emaild, the AD DNS name without its
-    ''' first label, and finally a prompted value. A domain that works is kept for the following
-    ''' stores.
+    ''' first label, and finally a prompted value (a silent run tries emaild again). A domain that
+    ''' works is kept for the following stores.
     ''' </summary>
     Private Sub RegStoreEvent()
 
@@ -336,7 +337,7 @@ Module InstallTool
                 If RegEvent(DnsName.Substring(DnsName.IndexOf(".") + 1), guid) Then
                     emaild = DnsName.Substring(DnsName.IndexOf(".") + 1)
                 Else
-                    emaild = InputBox("We have tried installing SpamAssassin on " & DnsName() & ". This appears to be different from your email domain. Please enter your email domain below:")
+                    If Silent = False Then emaild = InputBox("We have tried installing SpamAssassin on " & DnsName() & ". This appears to be different from your email domain. Please enter your email domain below:")
                     If Not RegEvent(emaild, guid) Then
                         fail += 1
                         msg = "All domain combinations failed on: " & guid
@@ -383,6 +384,7 @@ Module InstallTool
             oRec.Open(sURL + "/" & "SpamKillerNewContactEvent", oConn, ADODB.ConnectModeEnum.adModeWrite)
             oRec.DeleteRecord()
             oRec.Close()
+            oConn.Close()
         Next
 
     End Sub
@@ -538,8 +540,8 @@ Module InstallTool
         Dim msg As String
 
         Try
-            ' Opening the chain throws if any key is missing, which is treated as "no older
-            ' release".
+            ' A missing key throws inside the chain, or gives Nothing at its end; either is
+            ' treated as "no older release".
             key = Microsoft.Win32.Registry.LocalMachine.OpenSubKey _
                 ("Software"). _
                 OpenSubKey("Galvolix"). _
@@ -547,6 +549,7 @@ Module InstallTool
         Catch
             Exit Sub
         End Try
+        If key Is Nothing Then Exit Sub
 
         msg = "Upgrade detected"
         Log(msg)
@@ -561,7 +564,9 @@ Module InstallTool
         If oldPrefsDir = Nothing Then
             ' The suffix is collapsed after joining, e.g. "…\Enterprise\" + "\Rules" gives
             ' "…\Enterprise\Rules".
-            oldPrefsDir = InputBox("Please enter directoy of previous installation", "Upgrade", "C:\Program Files\Galvolix\SpamAssassin Enterprise\")
+            ' A silent run takes the default directory the prompt offers.
+            oldPrefsDir = "C:\Program Files\Galvolix\SpamAssassin Enterprise\"
+            If Silent = False Then oldPrefsDir = InputBox("Please enter directoy of previous installation", "Upgrade", oldPrefsDir)
             oldPrefsDir += "\Rules"
             oldPrefsDir = oldPrefsDir.Replace("\\", "\")
         End If

@@ -16,14 +16,17 @@ Public Class UserPasswordForm
     'Returns true if successful, false if not
     '</Summary>
     Public Function GetUserInfo(ByRef user As String, ByRef pass As String, ByRef domain As String) As Boolean
-        ShowDialog()
+        ' Only OK with verified details ends the dialog with OK; the close box clears the
+        ' username as Cancel does.
+        If ShowDialog() <> System.Windows.Forms.DialogResult.OK Then UsernameText.Text = ""
 
         user = UsernameText.Text
         pass = PasswordText.Text
         domain = DomainText.Text
         Dispose()
 
-        ' Cancel clears the username, so an empty user is how cancellation reaches the caller.
+        ' Cancel and the close box clear the username, so an empty user is how cancellation
+        ' reaches the caller.
         If user = "" Then
             Return False
         Else
@@ -62,12 +65,11 @@ Public Class UserPasswordForm
     End Function
 
     Private Sub OKButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles OKButton.Click
-        Me.Hide()
-
-        'Check user/pass validity
+        'Check user/pass validity; rejected details keep the dialog open
         If VerifyUser() = False Then
             MsgBox("Invalid username/password.")
-            Me.Show()
+        Else
+            Me.DialogResult = System.Windows.Forms.DialogResult.OK
         End If
 
     End Sub

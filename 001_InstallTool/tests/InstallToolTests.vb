@@ -34,7 +34,10 @@ Public Class InstallToolTests
 
     <Fact>
     Public Sub SilentInstallSetsUpEveryPart()
+        ' The vendor's key without the old product's key under it is no upgrade.
+        Directory.CreateDirectory(Path.Combine(Home, "registry/LocalMachine/software/galvolix"))
         Dim log As String = Run("00FF10", "CORP", "admin", "Secret#1")
+        Assert.DoesNotContain("Upgrade detected", log)
 
         Assert.Contains("type=""bytearray"">AP8Q</value>", RegistryValues())
         Dim complus As String() = Read("complus").Split(ControlChars.Lf)
@@ -67,6 +70,12 @@ Public Class InstallToolTests
                           "Store Events registered on: file://./backofficestorage/ADMIN/example.com/", "IIS page modified", "Component installation finished"}
             Assert.Contains(":: " & line, log)
         Next
+    End Sub
+
+    <Fact>
+    Public Sub AnUnattendedInstallThatFindsNoStoreUnderEitherDomainFailsWithoutAPrompt()
+        Directory.Move(Path.Combine(Home, "store/ADMIN/example.com"), Path.Combine(Home, "store/ADMIN/elsewhere.example"))
+        Assert.Contains(":: General Error: Failed to register Store Events", Run("00", "CORP", "admin", "Secret#1"))
     End Sub
 
     <Fact>
@@ -118,11 +127,57 @@ Public Class InstallToolTests
         Assert.Equal(installs, File.Exists(Path.Combine(Home, "complus")))
     End Sub
 
+    ''' <summary>
+    ''' Answers the account window as a user would: the details and OK, then the close box once a
+    ''' message box has rejected them. Gives what GetUserInfo returns and hands back.
+    ''' </summary>
+    Private Function AskAccount(ByVal password As String) As String
+        Dim window As New UserPasswordForm, user As String = Nothing, pass As String = Nothing, domain As String = Nothing
+        Dim sent As Boolean = False, rejected As Boolean = False
+        Dim timer As New Timer With {.Interval = 50}
+        AddHandler timer.Tick,
+            Sub()
+                Dim box As Form = Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(f) f IsNot window AndAlso f.Modal AndAlso f.Visible)
+                If box IsNot Nothing Then
+                    rejected = sent
+                    box.DialogResult = DialogResult.OK
+                ElseIf rejected Then
+                    rejected = False
+                    window.Close()
+                ElseIf Not sent AndAlso window.Visible Then
+                    sent = True
+                    window.DomainText.Text = "CORP"
+                    window.UsernameText.Text = "admin"
+                    window.PasswordText.Text = password
+                    window.BeginInvoke(New MethodInvoker(AddressOf window.OKButton.PerformClick))
+                End If
+            End Sub
+        ' The window offers the login as DOMAIN\user; a login without a domain fails its Load and it opens blank.
+        Dim ignore As New Threading.ThreadExceptionEventHandler(Sub(s, e) Return)
+        AddHandler Application.ThreadException, ignore
+        timer.Start()
+        Try
+            Return window.GetUserInfo(user, pass, domain) & " " & domain & "\" & user & " " & pass
+        Finally
+            timer.Dispose()
+            RemoveHandler Application.ThreadException, ignore
+        End Try
+    End Function
+
+    <Fact>
+    Public Sub TheAccountWindowGivesOnlyVerifiedDetails()
+        ' A rejected password keeps the window open, and its close box then cancels as Cancel does.
+        Assert.Equal("False CORP\ Wrong", AskAccount("Wrong"))
+        Assert.Equal("True CORP\admin Secret#1", AskAccount("Secret#1"))
+    End Sub
+
     <Fact>
     Public Sub UninstallLeavesNoApplicationRegistrationOrSmtpBinding()
         Run("00", "CORP", "admin", "Secret#1")
         Dim registrations = {"SpamKillerNewMailEvent", "SpamKillerNewContactEvent"}.Select(Function(n) Path.Combine(Home, StoreEvents, n))
         Assert.All(registrations, Sub(f) Assert.True(File.Exists(f)))
+        ' The site's own application stands before ours in the catalog: both go.
+        File.WriteAllText(Path.Combine(Home, "complus"), "Applications" & vbTab & vbTab & "Name=IIS-{Default Web Site//Root/spamkiller}" & vbTab & "ID={0A1B2C3D-0000-0000-0000-000000000002}" & vbLf & Read("complus"))
 
         Run("/u")
 
