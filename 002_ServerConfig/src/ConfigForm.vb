@@ -358,7 +358,7 @@ Public Class ConfigForm
     Private Sub LoadRules(ByRef rules As Array)
 
         ' The bar's maximum is the rule count and advances one step per rule. If any rule fails,
-        ' the remaining rules are skipped, rows already added stay, and the box is hidden in both
+        ' the remaining rules are skipped, rows already added stay, and the box is closed in both
         ' cases.
         Dim box As New ProgressDialog
         With box
@@ -415,7 +415,7 @@ Public Class ConfigForm
             MsgBox("There was an error loading rules : " & Err.Description, MsgBoxStyle.OKOnly, "SpamKiller ESB")
         End Try
 
-        box.Hide()
+        box.Close()
 
     End Sub
 
@@ -435,6 +435,10 @@ Public Class ConfigForm
                     .name = RuleList.SelectedItems(0).SubItems(0).Text
                 End With
                 deletedRules.Add(rule)
+                ' A set still pending for the rule would write it back after the delete.
+                For Each pending As SpamRule In changedRules.ToArray()
+                    If pending.name = rule.name Then changedRules.Remove(pending)
+                Next
                 RuleList.Items.Remove(RuleList.SelectedItems.Item(0))
             End If
         End If
@@ -552,7 +556,7 @@ Public Class ConfigForm
                 listitem.SubItems(3).Text = dialog.RuleScore.Value
                 ' The dialog's class text has no eval suffix, so " eval" is appended again for
                 ' eval rows. For example "header" becomes "header eval", which StringtoRuleTest
-                ' maps to "head_eval". Eval rule text is not copied back because its definition
+                ' maps to "head_evals". Eval rule text is not copied back because its definition
                 ' box was disabled.
                 If listitem.SubItems(4).Text = "eval" Then
                     listitem.SubItems(2).Text = listitem.SubItems(2).Text & " eval"
@@ -650,15 +654,15 @@ Public Class ConfigForm
             Case "fastbody"
                 Return ("fast_body_tests")
             Case "body eval"
-                Return ("body_eval")
+                Return ("body_evals")
             Case "header eval"
-                Return ("head_eval")
+                Return ("head_evals")
             Case "uri eval"
-                Return ("uri_eval")
+                Return ("uri_evals")
             Case "fullbody eval"
-                Return ("full_eval")
+                Return ("full_evals")
             Case "rawbody eval"
-                Return ("rawbody_eval")
+                Return ("rawbody_evals")
             Case Else
                 Return ("body_tests")
 
@@ -695,7 +699,7 @@ Public Class ConfigForm
         If MsgBox("Are you sure?", MsgBoxStyle.YesNo Or MsgBoxStyle.Question, "Confirm Restore Defaults") = MsgBoxResult.No Then
             Exit Sub
         End If
-        Dim folder = RegKey.GetValue("RulesPath")
+        Dim folder = RegKey.GetValue("RulesPath", DEFAULT_RULES_PATH)
 
         Try
             Kill(folder & "\rules.cf")
@@ -714,12 +718,18 @@ Public Class ConfigForm
         Try
             spamc.Init(folder, "")
         Catch
-            Throw New Exception("Error initilazing SpamC")
+            MsgBox("Error initilazing SpamC : " & Err.Description, MsgBoxStyle.OKOnly, "SpamKiller ESB")
+            Exit Sub
         End Try
 
         ' load the rules in spamd
         RuleList.Items.Clear()
         LoadRules(spamc.getRules)
+        ' Changes made before the restore are dropped with the rules they were made to.
+        enabledRules.Clear()
+        disabledRules.Clear()
+        deletedRules.Clear()
+        changedRules.Clear()
         MsgBox("Default Rule settings restored", MsgBoxStyle.OKOnly, "SpamKiller ESB")
     End Sub
 
@@ -793,7 +803,7 @@ Public Class ConfigForm
 
     ''' <summary>
     ''' A licence status above 0 only prompts the user, and loading continues. Any load error shows
-    ''' its message and hides the form.
+    ''' its message and closes the form as soon as it loads.
     ''' </summary>
     Private Sub LoadSettings()
         Dim licenseFlag As Short
@@ -815,7 +825,8 @@ Public Class ConfigForm
 
         Catch
             MsgBox("There was an error loading settings : " & Err.Description, MsgBoxStyle.OKOnly, "SpamKiller ESB")
-            Me.Hide()
+            ' Not shown yet, so hiding would not keep Application.Run from showing it half-loaded.
+            AddHandler Load, Sub() Close()
         End Try
     End Sub
 
@@ -1113,7 +1124,7 @@ Public Class ConfigForm
         End Try
 
 
-        box.Hide()
+        box.Close()
         box = Nothing
 
 

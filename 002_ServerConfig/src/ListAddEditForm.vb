@@ -26,4 +26,9 @@ Public Class ListAddEditForm
         Address.Text = ""
         Me.Hide()
     End Sub
+
+    Private Sub ListAddEditForm_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles MyBase.Closing
+        ' The close box saves nothing either: only Save ends the dialog with OK.
+        If DialogResult <> DialogResult.OK Then Address.Text = ""
+    End Sub
 End Class

@@ -124,6 +124,15 @@ Public Class ConfigFormTests
     End Sub
 
     <Fact>
+    Public Sub AWindowWhoseSettingsFailToLoadSaysSoAndCloses()
+        Key.SetValue("RulesPath", Path.Combine(Home, "missing"))
+        Dim form As ConfigForm = Nothing
+        Assert.Equal({"SpamKiller ESB"}, Answering(Sub() form = New ConfigForm, Ok))
+        form.Show()
+        Assert.False(form.Visible)
+    End Sub
+
+    <Fact>
     Public Sub AnEditedRuleIsSavedAndACancelledEditLeavesItAsItWas()
         IO.File.WriteAllText(Path.Combine(Rules, "rules.cf"), "body MY_OFFER /special offer/" & vbLf & "describe MY_OFFER Offers" & vbLf & "score MY_OFFER 2.5" & vbLf)
         Dim form As ConfigForm = Open()
@@ -155,6 +164,14 @@ Public Class ConfigFormTests
         Assert.False(form.BlackListFromEditButton.Enabled)
 
         Answering(Sub() form.BlackListFromAddButton.PerformClick(), Entry("spammer@example.net"))
+        ' An edit left by the close box changes nothing.
+        form.BlackListFromList.SelectedIndex = 0
+        Answering(Sub() form.BlackListFromEditButton.PerformClick(),
+                  Sub(dialog)
+                      CType(dialog, ListAddEditForm).Address.Text = "other@example.net"
+                      dialog.Close()
+                  End Sub)
+        Assert.Equal({"spammer@example.net"}, form.BlackListFromList.Items.Cast(Of String)())
         form.CancelButton.PerformClick()
         Assert.False(form.Visible)
         Assert.Equal("", Text("rules", "whitelist.cf"))
@@ -194,20 +211,26 @@ Public Class ConfigFormTests
         Assert.NotNull(Row(form, "TRACKER_ID"))
 
         Row(form, "CHEAP_PILLS").Selected = True
+        ' An edit still pending when the rule is removed does not bring it back.
+        Answering(Sub() form.EditRuleButton.PerformClick(), Sub(dialog) CType(dialog, RuleAddEditForm).SaveButton.PerformClick())
         Answering(Sub() form.RemoveRuleButton.PerformClick(), Yes)
         form.ApplyButton.PerformClick()
         Assert.DoesNotContain("CHEAP_PILLS", Text("rules", "rules.cf"))
     End Sub
 
     <Fact>
-    Public Sub RestoreDefaultsDeletesTheCustomRules()
+    Public Sub RestoreDefaultsDeletesTheCustomRulesAndTheChangesNotYetApplied()
         IO.File.WriteAllText(Path.Combine(Rules, "rules.cf"), "body MY_OFFER /special offer/" & vbLf)
         Dim form As ConfigForm = Open()
         form.TabControl.SelectedTab = form.RulesTab
+        Row(form, "GTUBE").Selected = True
+        Row(form, "GTUBE").Checked = False
         Answering(Sub() form.RestoreRulesButton.PerformClick(), Yes, Ok)
         Assert.False(IO.File.Exists(Path.Combine(Rules, "rules.cf")))
         Assert.Null(Row(form, "MY_OFFER"))
-        Assert.NotNull(Row(form, "GTUBE"))
+        Assert.True(Row(form, "GTUBE").Checked)
+        form.ApplyButton.PerformClick()
+        Assert.False(IO.File.Exists(Path.Combine(Rules, "rules.cf")))
     End Sub
 
     <Fact>
