@@ -140,6 +140,10 @@ Friend Module Contact
                 If Not contact.fields(SA_CONTACT_EMAIL1).value Is Nothing Then RemoveEmailFromWhitelist(spamc, CType(contact.fields(SA_CONTACT_EMAIL1).value, String))
                 If Not contact.fields(SA_CONTACT_EMAIL2).value Is Nothing Then RemoveEmailFromWhitelist(spamc, CType(contact.fields(SA_CONTACT_EMAIL2).value, String))
                 If Not contact.fields(SA_CONTACT_EMAIL3).value Is Nothing Then RemoveEmailFromWhitelist(spamc, CType(contact.fields(SA_CONTACT_EMAIL3).value, String))
+                ' The stored addresses go too, so a move back adds them again.
+                contact.fields(SA_CONTACT_EMAIL1).value = ""
+                contact.fields(SA_CONTACT_EMAIL2).value = ""
+                contact.fields(SA_CONTACT_EMAIL3).value = ""
                 contact.fields.update()
                 contact.datasource.save()
 
@@ -172,7 +176,9 @@ Friend Module Contact
         fold.Fields(CONTACTS_IMPORTED_FLAG).Value = True
         fold.Fields.Update()
         fold.DataSource.Save()
-        ContactsImportedUsers.Add(user, True)
+        SyncLock ContactsImportedUsers
+            ContactsImportedUsers.Add(user, True)
+        End SyncLock
     End Function
 
     ''' <summary>
@@ -187,6 +193,7 @@ Friend Module Contact
                 Dim inbox As New ADODB.Record
                 inbox.Open(GetMailboxString(CType(recitem.Source, String)) & "/" & InboxString)
                 UseFlag = CType(inbox.Fields(CONTACTS_IMPORTED_FLAG).Value, Boolean)
+                inbox.Close()
 
             Else
                 UseFlag = True
@@ -252,14 +259,19 @@ Friend Module Contact
                             AddEmailToWhitelist(spamc, contact.Email, user)
                             If Not contact.Email Is Nothing Then contact.Fields(SA_CONTACT_EMAIL1).Value = contact.Email
                             AddEmailToWhitelist(spamc, contact.Email2, user)
-                            If Not contact.Email2 Is Nothing Then contact.Fields(SA_CONTACT_EMAIL1).Value = contact.Email2
+                            If Not contact.Email2 Is Nothing Then contact.Fields(SA_CONTACT_EMAIL2).Value = contact.Email2
                             AddEmailToWhitelist(spamc, contact.Email3, user)
-                            If Not contact.Email3 Is Nothing Then contact.Fields(SA_CONTACT_EMAIL1).Value = contact.Email3
+                            If Not contact.Email3 Is Nothing Then contact.Fields(SA_CONTACT_EMAIL3).Value = contact.Email3
+                            ' The stored addresses are the baseline the contact's next save compares with.
+                            contact.Fields.Update()
+                            contact.DataSource.Save()
                         Catch
                         End Try
                         .MoveNext()
                     Loop
+                    .Close()
                 End With
+                conn.Close()
 
 
                 ' The flag is set only after the whitelist is saved. If anything earlier throws,

@@ -340,8 +340,9 @@ Friend Module EventHandlerModule
         Dim initMsg As String = "InitSpamClient"
         LogMessage(initMsg, DEBUG_LEVEL)
 
-        ' Pool size defaults to 1, and the semaphore gets that many permits.
+        ' Pool size defaults to 1, zero counts as 1, and the semaphore gets that many permits.
         spamdPoolSize = CType(RegKey.GetValue(SPAMD_POOL_KEY, 1), Integer)
+        If spamdPoolSize = 0 Then spamdPoolSize = 1
 
         SPAM_CLIENT_THROTTLE = CType(RegKey.GetValue(SPAM_CLIENT_THROTTLE_KEY_NAME, SPAM_CLIENT_THROTTLE_DEFAULT), Integer)
 
@@ -502,7 +503,10 @@ Friend Module EventHandlerModule
                 ' False.
                 If EnabledUsers(username) Is Nothing Then
                     IsEnabled = IsMember(user, SAUserGroup)
-                    EnabledUsers(username) = IsEnabled
+                    ' Written under the lock the clearing thread holds, as other events write too.
+                    SyncLock EnabledUsers
+                        EnabledUsers(username) = IsEnabled
+                    End SyncLock
                     msg = "User " + username + " is now cached"
                     LogMessage(msg, DEBUG_LEVEL)
                 Else
@@ -1065,7 +1069,10 @@ Friend Module EventHandlerModule
         goCommand.CommandText = userselection
         Dim rs As ADODB.Recordset = goCommand.Execute
         ' An unknown user throws. ProcessBeginSave does not catch it.
-        If rs.RecordCount = 0 Then Throw New Exception("User " + username + " was not found in Active Directory. Searched: " + userselection)
+        If rs.RecordCount = 0 Then
+            userConnection.Close()
+            Throw New Exception("User " + username + " was not found in Active Directory. Searched: " + userselection)
+        End If
 
         While Not rs.EOF
 
@@ -1111,9 +1118,10 @@ Friend Module EventHandlerModule
         endIdx = url.IndexOf("/", begIdx)
         If endIdx = -1 Then
             ' A url with nothing after the user name takes the rest of the string as its end.
-            endIdx = url.Length - 1
+            endIdx = url.Length
         End If
-        If begIdx < 0 Then
+        ' Without "/mbx/", IndexOf's -1 gives 4.
+        If begIdx < 5 Then
             Throw New Exception("MBX not in urlstring. : " + url)
         Else
             username = url.Substring(begIdx, endIdx - begIdx)

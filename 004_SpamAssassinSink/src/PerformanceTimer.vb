@@ -65,17 +65,20 @@ Public Class PerformanceTimer
         End Sub
 
         Public Sub LogTime(ByVal time As Long)
-            If time > max Then
-                max = time
-            End If
-            ' A min of 0 counts as unset, so the first sample always becomes the minimum.
-            If time < min Or min = 0 Then
-                min = time
-            End If
-            ' This is a running mean, for example count 2, avg 10, time 40 gives (20 + 40) / 3 =
-            ' 20.
-            avg = (CDbl((count * avg + time)) / (count + 1))
-            count += 1
+            ' Timers of one label stop on several worker threads.
+            SyncLock Me
+                If time > max Then
+                    max = time
+                End If
+                ' A min of 0 counts as unset, so the first sample always becomes the minimum.
+                If time < min Or min = 0 Then
+                    min = time
+                End If
+                ' This is a running mean, for example count 2, avg 10, time 40 gives (20 + 40) / 3 =
+                ' 20.
+                avg = (CDbl((count * avg + time)) / (count + 1))
+                count += 1
+            End SyncLock
         End Sub
 
         Public Overrides Function ToString() As String

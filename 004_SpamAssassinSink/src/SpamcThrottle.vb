@@ -4,6 +4,7 @@ Public Class SpamcThrottle
     Private myspamc As interop.spamc.ISpamClient
     Private mymsginfo As MessageInfo
     Private myreport As interop.spamc.ISpamReport
+    Private myerror As Exception
     Public Sub New(ByRef spamc As interop.spamc.ISpamClient, ByRef mi As MessageInfo, ByRef report As interop.spamc.ISpamReport)
         myspamc = spamc
         mymsginfo = mi
@@ -24,6 +25,8 @@ Public Class SpamcThrottle
             Throw New Exception("ProcessMessage spamc timeout: " & mymsginfo.MessageText)
         End If
         Monitor.Exit(myspamc)
+        ' A scan that failed fails the caller too, instead of leaving it an unfilled report.
+        If Not myerror Is Nothing Then Throw New Exception("ProcessMessage spamc failed: " & myerror.Message, myerror)
     End Sub
     Private Sub ProcessMessage2()
         Try
@@ -32,10 +35,11 @@ Public Class SpamcThrottle
             myspamc.ProcessMessage(mymsginfo.MessageText, mymsginfo.username, CType(myreport, interop.spamc.SpamReport))
             t.StopTimer()
             LogMessage("ProcessMessage returned.", 10)
-        Catch
+        Catch ex As Exception
+            myerror = ex
         End Try
-        ' The empty Catch above makes sure the waiting thread is always woken, even when
-        ' ProcessMessage throws.
+        ' The Catch above keeps the error for the waiting thread and makes sure that thread is
+        ' always woken, even when ProcessMessage throws.
         Monitor.Enter(myspamc)
         Monitor.PulseAll(myspamc)
         Monitor.Exit(myspamc)

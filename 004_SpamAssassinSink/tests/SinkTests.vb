@@ -164,6 +164,19 @@ Public Class SinkTests
     End Sub
 
     <Fact>
+    Public Sub WithAPoolSizeOfZeroOneSpamClientStillScans()
+        Key.SetValue("spamd_pool_size", 0)
+        CallModule("InitSpamClient")
+        Try
+            SaveBehindTheCheck(Lay("alice/Inbox", "offer.eml", Message("Offer", Gtube)))
+        Finally
+            Key.DeleteValue("spamd_pool_size")
+            CallModule("InitSpamClient")
+        End Try
+        Assert.Single(Items("alice/Junk Mail"))
+    End Sub
+
+    <Fact>
     Public Sub APlainMessageStaysInTheInboxWithItsSubjectAndBody()
         Dim url As String = Lay("alice/Inbox", "lunch.eml", Message("Lunch", "Shall we meet at noon?"))
         SaveBehindTheCheck(url)
@@ -193,8 +206,8 @@ Public Class SinkTests
 
     <Fact>
     Public Sub TheFirstInboxMailImportsTheContactsOnce()
-        Lay("alice/Contacts", "dave.eml", "contentclass: urn:content-classes:person" & vbCrLf &
-            "email1: dave@partner.example" & vbCrLf & "email2: d.d@partner.example" & vbCrLf & vbCrLf)
+        Dim dave As String = Lay("alice/Contacts", "dave.eml", "contentclass: urn:content-classes:person" & vbCrLf &
+            "email1: dave@partner.example" & vbCrLf & "email2: d.d@partner.example" & vbCrLf & "email3: dd@partner.example" & vbCrLf & vbCrLf)
         SaveBehindTheCheck(Lay("alice/Inbox", "one.eml", Message("Lunch", "Noon?")))
         Assert.Contains("dave@partner.example", Prefs("alice"))
         Assert.Contains("d.d@partner.example", Prefs("alice"))
@@ -204,6 +217,14 @@ Public Class SinkTests
         Lay("alice/Contacts", "erin.eml", "contentclass: urn:content-classes:person" & vbCrLf & "email1: erin@partner.example" & vbCrLf & vbCrLf)
         SaveBehindTheCheck(Lay("alice/Inbox", "two.eml", Message("Lunch", "Noon?")))
         Assert.DoesNotContain("erin@partner.example", Prefs("alice"))
+
+        ' The import kept each address as the baseline, so a changed first address swaps just that one.
+        File.WriteAllText(Stubs.StoreItem.PathOf(dave), Item(dave).Replace("email1: dave@", "email1: david@"))
+        SaveBehindTheCheck(dave)
+        Assert.DoesNotContain("dave@partner.example", Prefs("alice"))
+        For Each address In {"david@partner.example", "d.d@partner.example", "dd@partner.example"}
+            Assert.Contains(address, Prefs("alice"))
+        Next
     End Sub
 
     <Fact>
@@ -221,5 +242,10 @@ Public Class SinkTests
         File.Move(Stubs.StoreItem.PathOf(url), Stubs.StoreItem.PathOf(moved))
         SaveBehindTheCheck(moved)
         Assert.DoesNotContain("new@partner.example", Prefs("alice"))
+
+        ' Moved back, it puts its address in again.
+        File.Move(Stubs.StoreItem.PathOf(moved), Stubs.StoreItem.PathOf(url))
+        SaveBehindTheCheck(url)
+        Assert.Contains("new@partner.example", Prefs("alice"))
     End Sub
 End Class
