@@ -121,8 +121,12 @@ Partial Public Class EventControl
         ' Only the first store's event is read and taken to stand for all stores. With no
         ' stores, indexing element 0 throws.
         obj = GetEvent(cnn, CStr(GuidList(0)))
-        enabled = obj.Fields(PROP_ENABLED).Value
-        cnn.Close()
+        Try
+            enabled = obj.Fields(PROP_ENABLED).Value
+        Finally
+            obj.Close()
+            cnn.Close()
+        End Try
         Return enabled
     End Function
 
@@ -136,6 +140,7 @@ Partial Public Class EventControl
             evt = GetEvent(cnn, CType(obj, String))
             evt.Fields(PROP_ENABLED).Value = Enabled
             evt.Fields.Update()
+            evt.Close()
             ' Closed on every pass because GetEvent reopens the same connection with a
             ' different per-store path.
             cnn.Close()
@@ -152,7 +157,8 @@ Partial Public Class EventControl
     End Function
 
     ''' <summary>
-    ''' The caller owns the opened connection and must close it.
+    ''' The caller owns the opened connection and must close it. A record that fails to open
+    ''' closes it here.
     ''' </summary>
     Private Function GetEvent(ByRef c As ADODB.Connection, ByVal Guid As String) As ADODB.Record
         Dim AD_Domain As Object
@@ -165,9 +171,14 @@ Partial Public Class EventControl
         Dim rec As New ADODB.Record
         ' adFailIfNotExists means the event registration must already exist in every store; it
         ' is never created here.
-        rec.Open(path + "/" & "SpamKillerNewMailEvent",
-                c,
-                ConnectModeEnum.adModeReadWrite, RecordCreateOptionsEnum.adFailIfNotExists, RecordOpenOptionsEnum.adOpenRecordUnspecified, "", "")
+        Try
+            rec.Open(path + "/" & "SpamKillerNewMailEvent",
+                    c,
+                    ConnectModeEnum.adModeReadWrite, RecordCreateOptionsEnum.adFailIfNotExists, RecordOpenOptionsEnum.adOpenRecordUnspecified, "", "")
+        Catch
+            c.Close()
+            Throw
+        End Try
 
         Return rec
     End Function
