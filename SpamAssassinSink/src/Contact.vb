@@ -78,7 +78,7 @@ Friend Module Contact
         If contacts_name <> "" Then
             is_contact_folder = InFolder(url, contacts_name)
         End If
-        LogMessage("IsContactFolder: " & is_contact_folder & " : " & url, 10)
+        LogMessage("IsContactFolder: " & is_contact_folder & " : " & url, DEBUG_LEVEL)
         Return is_contact_folder
     End Function
 
@@ -89,7 +89,7 @@ Friend Module Contact
     ''' </summary>
     Public Function ProcessContactSave(ByRef msginfo As MessageInfo) As Boolean
         Dim allow As Boolean = True
-        LogMessage("Begin ProcessContactSave", 10)
+        LogMessage("Begin ProcessContactSave", DEBUG_LEVEL)
         Dim spamc As interop.spamc.ISpamClient = Nothing
 
         Try
@@ -214,12 +214,12 @@ Friend Module Contact
 
     Public Sub ImportContacts(ByRef msginfo As MessageInfo)
         Dim spamc As interop.spamc.ISpamClient = Nothing
-        LogMessage("Importing contacts for user: " & msginfo.username, 10)
+        LogMessage("Importing contacts for user: " & msginfo.username, DEBUG_LEVEL)
         Try
 
             If ContactSyncPrefSet(msginfo.user) AndAlso Not ContactsImported(msginfo.recItem, msginfo.username) Then
                 Dim t As PTimer = timer.StartTimer("ImportContacts")
-                LogMessage("Importing contacts for user flag not set: " & msginfo.username, 5)
+                LogMessage("Importing contacts for user flag not set: " & msginfo.username, INFO_LEVEL)
                 ' Cuts the item URL back to the mailbox root. For example
                 ' ".../MBX/alias/Inbox/item.eml" keeps ".../MBX/alias", and the contacts folder
                 ' name is appended to that.
@@ -287,7 +287,7 @@ Friend Module Contact
                 If Not spamc Is Nothing Then PutSpamClient(spamc)
             Catch
             End Try
-            LogMessage("Error in in sync creation: " & Err.Description & ":" & Err.GetException.StackTrace, 1)
+            LogMessage("Error in in sync creation: " & Err.Description & ":" & Err.GetException.StackTrace, ERROR_LEVEL)
         End Try
     End Sub
 

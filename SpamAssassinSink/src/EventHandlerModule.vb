@@ -22,8 +22,8 @@ Friend Module EventHandlerModule
     ''' <summary>
     ''' Default score at which subjects are tagged and reports attached.
     ''' </summary>
-    Private Const DEFUALT_THRESHOLD As Integer = 5 'what level of spaminess deserves treatment
-    Public DEFAULT_INSTALL_PATH_KEY As String = System.Environment.SystemDirectory
+    Private Const DEFAULT_THRESHOLD As Integer = 5 'what level of spaminess deserves treatment
+    Public DEFAULT_INSTALL_PATH As String = System.Environment.SystemDirectory
 
     'Tweak the properties listed in this set of variables to set all functional preferences.
     'These preferences come from Registry.
@@ -75,7 +75,7 @@ Friend Module EventHandlerModule
     ' Active directory search stuff for IsMember()
     Private varDomainNC As String
     Private SAUserGroup As interop.activeds.IADsGroup
-    Private SAUSerGroupConnection As ADODB.Connection
+    Private SAUserGroupConnection As ADODB.Connection
     Private LogHandle As Integer
     Private RegistrationValid As Boolean
 
@@ -135,8 +135,7 @@ Friend Module EventHandlerModule
 
             perfMon = New PerfMonitor()
 
-            Dim minuteSpan As New System.TimeSpan(0, 1, 0)
-            myMinute = minuteSpan
+            myMinute = New System.TimeSpan(0, 1, 0)
 
             'check license
             CheckLicensing()
@@ -182,8 +181,8 @@ Friend Module EventHandlerModule
 
     Private Sub CloseSAUserGroup()
         SAUserGroup = Nothing
-        SAUSerGroupConnection.Close()
-        SAUSerGroupConnection = Nothing
+        SAUserGroupConnection.Close()
+        SAUserGroupConnection = Nothing
     End Sub
 
     Private Sub CloseLog()
@@ -361,8 +360,8 @@ Friend Module EventHandlerModule
         rulesLocation = CType(RegKey.GetValue("RulesPath", "C:\program files\Network Associates\SpamKiller ESB\rules"), String)
         debugLocation = ""
         ' An engine log path is passed only when log_level is not 1.
-        If RegKey.GetValue(LOG_KEY, 1) <> 1 Then
-            Dim installLocation As String = CType(RegKey.GetValue(INSTALL_PATH_KEY, DEFAULT_INSTALL_PATH_KEY), String)
+        If RegKey.GetValue(LOG_KEY, ERROR_LEVEL) <> ERROR_LEVEL Then
+            Dim installLocation As String = CType(RegKey.GetValue(INSTALL_PATH_KEY, DEFAULT_INSTALL_PATH), String)
             debugLocation = installLocation + "\EngineLog.log"
         End If
 
@@ -391,7 +390,7 @@ Friend Module EventHandlerModule
 
 
     Private Sub InitLog()
-        LogLevel = CType(RegKey.GetValue(LOG_KEY, 1), Integer)
+        LogLevel = CType(RegKey.GetValue(LOG_KEY, ERROR_LEVEL), Integer)
         ' The name "LogControlMutex" makes this mutex machine-wide and not just per instance.
         myLogLockoutMutex = New System.Threading.Mutex(False, "LogControlMutex")
         LogHandle = FreeFile()
@@ -409,15 +408,15 @@ Friend Module EventHandlerModule
         varDomainNC = CType(rootDSE.Get("defaultNamingContext"), String)
 
         'prepare connection using adodb
-        SAUSerGroupConnection = New ADODB.Connection
+        SAUserGroupConnection = New ADODB.Connection
         Dim goCommand As New ADODB.Command
-        SAUSerGroupConnection.Provider = "ADsDSOObject"
-        SAUSerGroupConnection.Open("ADs Provider")
+        SAUserGroupConnection.Provider = "ADsDSOObject"
+        SAUserGroupConnection.Open("ADs Provider")
 
         'create selection statement for this user, and store domain specific settings into ArrayList
         Dim groupSelectionStatement As String = "<GC://" & varDomainNC & _
            ">;(&(objectClass=group)(samAccountName=" & EscapeLdapFilterValue(groupname) & "));adspath,cn;subtree"
-        goCommand.ActiveConnection = SAUSerGroupConnection
+        goCommand.ActiveConnection = SAUserGroupConnection
         goCommand.CommandText = groupSelectionStatement
         Dim rs As ADODB.Recordset = goCommand.Execute
         ' Exactly one match is required. Throwing here stops the rest of Sub New.
@@ -638,35 +637,35 @@ Friend Module EventHandlerModule
 
         'Use MS here because it reads the debug headers
         'when DP1 copies the msg, data is lost.
-        Dim myMsg As New CDO.Message
-        Dim myMsg2 As New CDO.Message
+        Dim originalMsg As New CDO.Message
+        Dim copyMsg As New CDO.Message
 
-        myMsg.DataSource.OpenObject(msginfo.recItem, "_Record")
+        originalMsg.DataSource.OpenObject(msginfo.recItem, "_Record")
         ' Changes are made on a second message opened over the first, and only that copy is saved
         ' to the new container.
-        myMsg2.DataSource.OpenObject(myMsg, "IMessage")
+        copyMsg.DataSource.OpenObject(originalMsg, "IMessage")
 
         'set some fields. If these fields aren't set, backstore stops.
-        myMsg2.Fields.Item("http://schemas.microsoft.com/exchange/outlookmessageclass").Value = "IPM.Note"
-        myMsg2.Fields.Item("urn:schemas:httpmail:read").Value = 0
+        copyMsg.Fields.Item("http://schemas.microsoft.com/exchange/outlookmessageclass").Value = "IPM.Note"
+        copyMsg.Fields.Item("urn:schemas:httpmail:read").Value = 0
 
         ' A threshold of 0 tags every moved message whose score is not negative, when subject
         ' rewriting is on.
-        RewriteSubject(myMsg2, regSubjectTag, report, 0)
+        RewriteSubject(copyMsg, regSubjectTag, report, 0)
 
         ' This adds the X-spam-checker header and also updates
         ' the version if required.
-        AddSpamCheckerHeader(myMsg2, True)
-        AttachReport(myMsg2, report, 0)
-        AddSpamLevelHeader(myMsg2, report)
+        AddSpamCheckerHeader(copyMsg, True)
+        AttachReport(copyMsg, report, 0)
+        AddSpamLevelHeader(copyMsg, report)
 
         'Mark message as read.
-        myMsg2.Fields("http://schemas.microsoft.com/mapi/proptag/x0e070003").Value = 0
-        myMsg2.Fields.Update()
+        copyMsg.Fields("http://schemas.microsoft.com/mapi/proptag/x0e070003").Value = 0
+        copyMsg.Fields.Update()
 
-        Dim ds As CDO.IDataSource = CType(myMsg2, CDO.IDataSource)
+        Dim ds As CDO.IDataSource = CType(copyMsg, CDO.IDataSource)
         ds.SaveToContainer(dest)
-        MoveMessage = myMsg2
+        MoveMessage = copyMsg
     End Function
 
 
@@ -718,7 +717,7 @@ Friend Module EventHandlerModule
     End Sub
 
 
-    Private Sub AttachReport(ByRef recitem As Object, ByRef report As interop.spamc.SpamReport, Optional ByVal threshold As Decimal = DEFUALT_THRESHOLD, Optional ByVal usecdo As Boolean = True)
+    Private Sub AttachReport(ByRef recitem As Object, ByRef report As interop.spamc.SpamReport, Optional ByVal threshold As Decimal = DEFAULT_THRESHOLD, Optional ByVal usecdo As Boolean = True)
         ' attach_report 2 always attaches, 1 attaches only at or above the threshold, any other
         ' value never does.
         If ((2 = regAttachReport) Or _
@@ -739,7 +738,7 @@ Friend Module EventHandlerModule
         End If
     End Sub
 
-    Private Sub RewriteSubject(ByRef recItem As Object, ByVal subjectTag As String, ByRef report As interop.spamc.SpamReport, Optional ByVal threshold As Decimal = DEFUALT_THRESHOLD)
+    Private Sub RewriteSubject(ByRef recItem As Object, ByVal subjectTag As String, ByRef report As interop.spamc.SpamReport, Optional ByVal threshold As Decimal = DEFAULT_THRESHOLD)
         ' The default threshold is 5. rewrite_subject 0 turns this off.
         If CDec(report.score) >= threshold And Not regRewriteSubject = 0 Then
             perfMon.IncPerf(InstantPerf.SpamLevelFlaggedInSubject)
@@ -798,7 +797,7 @@ Friend Module EventHandlerModule
         ProcessSpam = False
 
         'MoveTo is -special-, lowest value it can be is 5.
-        Dim threshold As Decimal = DEFUALT_THRESHOLD
+        Dim threshold As Decimal = DEFAULT_THRESHOLD
         ' Tagging threshold: move_to_user when it is above zero, otherwise 5. Example:
         ' move_to_user 7 and a score of 6.5 leave the subject alone.
         If regMoveToUser > 0 Then threshold = CDec(regMoveToUser)
@@ -1152,7 +1151,7 @@ Friend Module EventHandlerModule
                 ' is in milliseconds, so the default 1440 * 1000 * 60 = 86,400,000 ms is 24 hours,
                 ' making cache_timeout a count of minutes. It must stay at or below 35791 for the
                 ' product to fit in an Integer.
-                System.Threading.Monitor.Wait(EnabledUsers, regCacheTimeout * DEFAULT_MSG_RESTART * 60)
+                System.Threading.Monitor.Wait(EnabledUsers, regCacheTimeout * 1000 * 60)
                 Dim msg As String = "Clearing AD Cache."
                 LogMessage(msg, DEBUG_LEVEL)
                 EnabledUsers.Clear()
@@ -1177,7 +1176,7 @@ Friend Module EventHandlerModule
                     weHoldMutex = True
                 End If
                 ' Errors also go to the Application event log.
-                If level = 1 Then
+                If level = ERROR_LEVEL Then
                     Diagnostics.EventLog.WriteEntry("SpamKiller ESB", msg, EventLogEntryType.Error)
                 End If
                 'Grab time once so we are closer to sync on msgs
@@ -1185,7 +1184,7 @@ Friend Module EventHandlerModule
                 Dim installLocation As String
                 Dim tempIntro As String = currentTime.ToShortDateString & _
                   "=" & currentTime.ToLongTimeString & "." & currentTime.Millisecond & ":: "
-                installLocation = CType(RegKey.GetValue(INSTALL_PATH_KEY, DEFAULT_INSTALL_PATH_KEY), String)
+                installLocation = CType(RegKey.GetValue(INSTALL_PATH_KEY, DEFAULT_INSTALL_PATH), String)
                 ' The file is opened and closed for each line so that other holders of the mutex
                 ' can append between writes.
                 FileOpen(LogHandle, installLocation + "\" + LogFile, OpenMode.Append, OpenAccess.Write, OpenShare.LockWrite)

@@ -20,7 +20,7 @@ Public Class MessageInfo
     Public Function SetRecItem(ByRef ri As Record)
         recItem = ri
         Try
-            ContentType = CType(CType(recItem, ADODB._Record).Fields("DAV:contentclass").Value, String)
+            ContentType = CType(recItem.Fields("DAV:contentclass").Value, String)
         Catch
             ContentType = "Unknown"
         End Try

@@ -57,11 +57,11 @@ Public Class PerfMonitor
 
     Public Sub New()
 
-        LogMessage("InitPerf", 10)
+        LogMessage("InitPerf", DEBUG_LEVEL)
         RestartMailsProcessed = 0
         ' RestartMailsProcessed starts at zero on every construction. MSG_RESTART_LIMIT falls
         ' back to 1000 when the registry value is absent.
-        MSG_RESTART_LIMIT = RegKey.GetValue("msg_restart_size", 1000)
+        MSG_RESTART_LIMIT = RegKey.GetValue(MSG_RESTART_KEY_NAME, DEFAULT_MSG_RESTART)
 
         'init from registry
         mailsProcessedCount = RegKey.GetValue("mails_processed_stat", 0)
@@ -85,15 +85,15 @@ Public Class PerfMonitor
 
     Public Function IncPerf(ByVal type As Integer)
         Select Case type
-            Case 1
+            Case mailsProcessed
                 Inc(MailsProcessedPerfCounter, "mails_processed_stat", mailsProcessedCount)
-            Case 2
+            Case spamsFound
                 Inc(SpamFoundPerfCounter, "spams_found_stat", spamsFoundCount)
-            Case 3
+            Case subjectsChanged
                 Inc(SubjectsChangedPerfCounter, "subjects_changed_stat", subjectsChangedCount)
-            Case 4
+            Case movedToUser
                 Inc(MovedToUserJunkPerfCounter, "moved_to_user_stat", movedToUserCount)
-            Case 5
+            Case movedToSystem
                 Inc(MovedToSystemJunkPerfCounter, "moved_to_system_stat", movedToSystemCount)
         End Select
 
@@ -109,7 +109,7 @@ Public Class PerfMonitor
                 pc.Increment()
             End If
         Catch
-            LogMessage("Error in performance increment: " & Err.Description & ":" & Err.GetException().StackTrace, 5)
+            LogMessage("Error in performance increment: " & Err.Description & ":" & Err.GetException().StackTrace, INFO_LEVEL)
         End Try
         ' This runs whether or not the counter increment succeeded.
         cachedVal = cachedVal + 1

@@ -14,7 +14,7 @@ Public Class SpamAssassinNewMailSink
     Implements interop.exoledb.IExStoreSyncEvents, interop.exoledb.ICreateRegistration
 
     Function ICreateRegistration_Register(ByVal pEventInfo As interop.exoledb.IExStoreEventInfo, ByVal bstrURLItem As String, ByVal lFlags As Integer) As Integer Implements interop.exoledb.ICreateRegistration.Register
-        LogMessage("OnRegister: " & bstrURLItem, 5)
+        LogMessage("OnRegister: " & bstrURLItem, INFO_LEVEL)
     End Function
 
     Private Sub OnSyncSave(ByVal pEventInfo As interop.exoledb.IExStoreEventInfo, ByVal bstrURLItem As String, ByVal lFlags As Integer) Implements interop.exoledb.IExStoreSyncEvents.OnSyncSave
@@ -29,8 +29,8 @@ Public Class SpamAssassinNewMailSink
             End If
         Catch
             ' Failures are logged and swallowed, so the save still goes ahead.
-            LogMessage("OnSyncSave Fail: " & Err.Number & vbTab & Err.Description & " : " & bstrURLItem, EventLogEntryType.Error)
-            LogMessage(Err.GetException.StackTrace, EventLogEntryType.Error)
+            LogMessage("OnSyncSave Fail: " & Err.Number & vbTab & Err.Description & " : " & bstrURLItem, ERROR_LEVEL)
+            LogMessage(Err.GetException.StackTrace, ERROR_LEVEL)
         End Try
     End Sub
 

@@ -11,7 +11,7 @@ Public Class SpamcThrottle
         myreport = report
     End Sub
     Public Sub ProcessMessage()
-        Dim th As New Threading.Thread(AddressOf ProcessMessage2)
+        Dim th As New Threading.Thread(AddressOf ProcessMessageWorker)
         ' The lock is taken before Start. The worker's PulseAll then cannot run until Wait
         ' releases the lock, so the signal is never missed.
         Monitor.Enter(myspamc)
@@ -20,7 +20,7 @@ Public Class SpamcThrottle
         ' gets an exception.
         If Not Monitor.Wait(myspamc, SPAM_CLIENT_THROTTLE) Then
             Monitor.Exit(myspamc)
-            LogMessage("Timeout waiting for interop.spamc. Aborting thread.", 1)
+            LogMessage("Timeout waiting for interop.spamc. Aborting thread.", ERROR_LEVEL)
             th.Abort()
             Throw New Exception("ProcessMessage spamc timeout: " & mymsginfo.MessageText)
         End If
@@ -28,13 +28,13 @@ Public Class SpamcThrottle
         ' A scan that failed fails the caller too, instead of leaving it an unfilled report.
         If Not myerror Is Nothing Then Throw New Exception("ProcessMessage spamc failed: " & myerror.Message, myerror)
     End Sub
-    Private Sub ProcessMessage2()
+    Private Sub ProcessMessageWorker()
         Try
-            LogMessage("Calling interop.spamc.ProcessMessage", 10)
+            LogMessage("Calling interop.spamc.ProcessMessage", DEBUG_LEVEL)
             Dim t As PTimer = timer.StartTimer("ProcessMessage")
             myspamc.ProcessMessage(mymsginfo.MessageText, mymsginfo.username, CType(myreport, interop.spamc.SpamReport))
             t.StopTimer()
-            LogMessage("ProcessMessage returned.", 10)
+            LogMessage("ProcessMessage returned.", DEBUG_LEVEL)
         Catch ex As Exception
             myerror = ex
         End Try
