@@ -89,7 +89,7 @@ Partial Class ConfigForm
     Friend WithEvents LoggingOnRadio As System.Windows.Forms.RadioButton
     Friend WithEvents Label4 As System.Windows.Forms.Label
     Friend WithEvents RuleName As System.Windows.Forms.ColumnHeader
-    Friend WithEvents Label14 As System.Windows.Forms.Label
+    Friend WithEvents OnOffLabel As System.Windows.Forms.Label
     Friend WithEvents TurnOffRadio As System.Windows.Forms.RadioButton
     Friend WithEvents TurnOnRadio As System.Windows.Forms.RadioButton
     Friend WithEvents RuleList As System.Windows.Forms.ListView
@@ -111,7 +111,7 @@ Partial Class ConfigForm
         Me.SystemTab = New System.Windows.Forms.TabPage
         Me.ProductVersionLabel = New System.Windows.Forms.Label
         Me.SystemGroupBox = New System.Windows.Forms.GroupBox
-        Me.Label14 = New System.Windows.Forms.Label
+        Me.OnOffLabel = New System.Windows.Forms.Label
         Me.Panel2 = New System.Windows.Forms.Panel
         Me.TurnOnRadio = New System.Windows.Forms.RadioButton
         Me.TurnOffRadio = New System.Windows.Forms.RadioButton
@@ -247,7 +247,7 @@ Partial Class ConfigForm
         '
         'SystemGroupBox
         '
-        Me.SystemGroupBox.Controls.AddRange(New System.Windows.Forms.Control() {Me.Label14, Me.Panel2, Me.Label4, Me.LoggingPanel, Me.Label3, Me.Panel1})
+        Me.SystemGroupBox.Controls.AddRange(New System.Windows.Forms.Control() {Me.OnOffLabel, Me.Panel2, Me.Label4, Me.LoggingPanel, Me.Label3, Me.Panel1})
         Me.SystemGroupBox.Location = New System.Drawing.Point(8, 64)
         Me.SystemGroupBox.Name = "SystemGroupBox"
         Me.SystemGroupBox.Size = New System.Drawing.Size(432, 120)
@@ -255,14 +255,14 @@ Partial Class ConfigForm
         Me.SystemGroupBox.TabStop = False
         Me.SystemGroupBox.Text = "System"
         '
-        'Label14
+        'OnOffLabel
         '
-        Me.Label14.Location = New System.Drawing.Point(16, 24)
-        Me.Label14.Name = "Label14"
-        Me.Label14.Size = New System.Drawing.Size(128, 24)
-        Me.Label14.TabIndex = 0
-        Me.Label14.Text = "SpamKiller is:"
-        Me.Label14.TextAlign = System.Drawing.ContentAlignment.MiddleLeft
+        Me.OnOffLabel.Location = New System.Drawing.Point(16, 24)
+        Me.OnOffLabel.Name = "OnOffLabel"
+        Me.OnOffLabel.Size = New System.Drawing.Size(128, 24)
+        Me.OnOffLabel.TabIndex = 0
+        Me.OnOffLabel.Text = "SpamKiller is:"
+        Me.OnOffLabel.TextAlign = System.Drawing.ContentAlignment.MiddleLeft
         '
         'Panel2
         '

@@ -350,8 +350,7 @@ Public Class ConfigForm
 
 
     Private Function NewSubItem(ByRef text As String)
-        Dim item As New System.Windows.Forms.ListViewItem.ListViewSubItem(Nothing, text)
-        Return item
+        Return New System.Windows.Forms.ListViewItem.ListViewSubItem(Nothing, text)
     End Function
 
 
@@ -676,16 +675,16 @@ Public Class ConfigForm
     ''' list and is taken out of the enabled list. The last toggle before saving decides which list
     ''' holds the name.
     ''' </summary>
-    Private Sub RuleList_ItemChecked(ByVal sender As Object, ByVal e As System.Windows.Forms.ItemCheckEventArgs) Handles RuleList.ItemCheck
-        Me.Name = RuleList.Items(e.Index).SubItems(0).Text
+    Private Sub RuleList_ItemCheck(ByVal sender As Object, ByVal e As System.Windows.Forms.ItemCheckEventArgs) Handles RuleList.ItemCheck
+        Dim ruleName As String = RuleList.Items(e.Index).SubItems(0).Text
         If e.CurrentValue = CheckState.Checked Then
-            disabledRules.Add(Me.Name)
-            enabledRules.Remove(Me.Name)
+            disabledRules.Add(ruleName)
+            enabledRules.Remove(ruleName)
             RuleList.Items(e.Index).ForeColor = Color.Gray
 
         Else
-            enabledRules.Add(Me.Name)
-            disabledRules.Remove(Me.Name)
+            enabledRules.Add(ruleName)
+            disabledRules.Remove(ruleName)
             RuleList.Items(e.Index).ForeColor = Color.Black
         End If
 
@@ -748,7 +747,7 @@ Public Class ConfigForm
         Catch
             TurnOnRadio.Enabled = False
             TurnOffRadio.Enabled = False
-            Label14.Enabled = False
+            OnOffLabel.Enabled = False
         End Try
 
     End Sub
@@ -831,7 +830,6 @@ Public Class ConfigForm
     End Sub
 
     Private Sub InitVersionNumber()
-        Dim version As String = RegKey.GetValue("Version")
         Dim SAEngineVersion As String = RegKey.GetValue("SAEngineVersion")
 
         ProductVersionLabel.Text = _
@@ -868,12 +866,10 @@ Public Class ConfigForm
 
 
     Private Sub LoadActionSettings()
-        Dim key As RegistryKey = RegKey
-
         ' Never is selected first as the fallback. Only stored values 1 and 2 override it, so any
         ' other value shows Never.
         AttachReportNeverRadio.Checked = True
-        Select Case key.GetValue("attach_report", DEFAULT_ATTACH_REPORT)
+        Select Case RegKey.GetValue("attach_report", DEFAULT_ATTACH_REPORT)
             Case 1
                 AttachReportToSpamRadio.Checked = True
             Case 2
@@ -882,43 +878,36 @@ Public Class ConfigForm
 
         ' Registry integers convert to Boolean, with 0 meaning unchecked and any other value
         ' meaning checked. Saving with Int(Checked) writes -1 for checked and 0 for unchecked.
-        RewriteSubjectCheckbox.Checked = key.GetValue("rewrite_subject", DEFAULT_REWRITE_SUBJECT)
-        SubjectPrefix.Text = key.GetValue("subject_tag", DEFAULT_SUBJECT_TAG)
-        SpamLevelStarsCheckbox.Checked = key.GetValue("spam_level_stars", DEFAULT_SPAM_LEVEL_STARS)
-        SpamLevelChar.Text = key.GetValue("spam_level_char", DEFAULT_SPAM_LEVEL_CHAR)
+        RewriteSubjectCheckbox.Checked = RegKey.GetValue("rewrite_subject", DEFAULT_REWRITE_SUBJECT)
+        SubjectPrefix.Text = RegKey.GetValue("subject_tag", DEFAULT_SUBJECT_TAG)
+        SpamLevelStarsCheckbox.Checked = RegKey.GetValue("spam_level_stars", DEFAULT_SPAM_LEVEL_STARS)
+        SpamLevelChar.Text = RegKey.GetValue("spam_level_char", DEFAULT_SPAM_LEVEL_CHAR)
 
         ' move_to_user is both the on flag and the level. Any non-zero value checks the box and
         ' becomes the threshold, and 0 unchecks it. An absent value gives 5, so the box is checked
         ' with threshold 5.
-        UserJunkCheckbox.Checked = key.GetValue("move_to_user", DEFAULT_MOVE_TO_USER_LEVEL)
+        UserJunkCheckbox.Checked = RegKey.GetValue("move_to_user", DEFAULT_MOVE_TO_USER_LEVEL)
         If UserJunkCheckbox.Checked Then _
-            UserJunkThreshold.Value = key.GetValue("move_to_user", DEFAULT_MOVE_TO_USER_LEVEL)
+            UserJunkThreshold.Value = RegKey.GetValue("move_to_user", DEFAULT_MOVE_TO_USER_LEVEL)
 
         ' move_to_system is deleted on save when the box is unchecked, so an absent value reads as
         ' the default 0 (off). The threshold then shows 15. A stored value checks the box and sets
         ' the threshold.
-        SystemJunkCheckbox.Checked = key.GetValue("move_to_system", DEFAULT_MOVE_TO_SYSTEM_ACTIVE)
+        SystemJunkCheckbox.Checked = RegKey.GetValue("move_to_system", DEFAULT_MOVE_TO_SYSTEM_ACTIVE)
         If SystemJunkCheckbox.Checked Then _
             SystemJunkThreshold.Value = _
-                key.GetValue("move_to_system", DEFAULT_MOVE_TO_SYSTEM_LEVEL) _
+                RegKey.GetValue("move_to_system", DEFAULT_MOVE_TO_SYSTEM_LEVEL) _
         Else _
-            SystemJunkThreshold.Value = 15
-        SystemJunkFolder = key.GetValue("system_junk_folder", DEFAULT_SYSTEM_JUNK_FOLDER)
-
-        ' This only drops the local alias. RegKey itself stays open for later reads and writes.
-        key = Nothing
+            SystemJunkThreshold.Value = DEFAULT_MOVE_TO_SYSTEM_LEVEL
+        SystemJunkFolder = RegKey.GetValue("system_junk_folder", DEFAULT_SYSTEM_JUNK_FOLDER)
     End Sub
 
     Private Sub SetStatLabels()
-        Dim key As RegistryKey = RegKey
-
-        SpamFoundLabel.Text = key.GetValue("spams_found_stat", DEFAULT_SPAMS_FOUND_STAT)
-        MailsProcessedLabel.Text = key.GetValue("mails_processed_stat", DEFAULT_MAILS_PROCESSED_STAT)
-        SubjectsChangedLabel.Text = key.GetValue("subjects_changed_stat", DEFAULT_SUBJECTS_CHANGED_STAT)
-        ToSystemJunkLabel.Text = key.GetValue("moved_to_system_stat", DEFAULT_MOVED_TO_SYSTEM_STAT)
-        ToUserJunkLabel.Text = key.GetValue("moved_to_user_stat", DEFAULT_MOVED_TO_USER_STAT)
-
-        key = Nothing
+        SpamFoundLabel.Text = RegKey.GetValue("spams_found_stat", DEFAULT_SPAMS_FOUND_STAT)
+        MailsProcessedLabel.Text = RegKey.GetValue("mails_processed_stat", DEFAULT_MAILS_PROCESSED_STAT)
+        SubjectsChangedLabel.Text = RegKey.GetValue("subjects_changed_stat", DEFAULT_SUBJECTS_CHANGED_STAT)
+        ToSystemJunkLabel.Text = RegKey.GetValue("moved_to_system_stat", DEFAULT_MOVED_TO_SYSTEM_STAT)
+        ToUserJunkLabel.Text = RegKey.GetValue("moved_to_user_stat", DEFAULT_MOVED_TO_USER_STAT)
     End Sub
 
     Private Sub InitSystemRadios()
@@ -987,40 +976,37 @@ Public Class ConfigForm
 
     Private Sub SaveActionSettings()
 
-        Dim key As RegistryKey = RegKey
-
         Dim tmpInt As Integer
 
         If (AttachReportNeverRadio.Checked) Then
-            key.SetValue("attach_report", 0)
+            RegKey.SetValue("attach_report", 0)
         ElseIf (AttachReportToSpamRadio.Checked) Then
-            key.SetValue("attach_report", 1)
+            RegKey.SetValue("attach_report", 1)
         ElseIf (AttachReportAlwaysRadio.Checked) Then
-            key.SetValue("attach_report", 2)
+            RegKey.SetValue("attach_report", 2)
         End If
 
-        key.SetValue("rewrite_subject", Int(RewriteSubjectCheckbox.Checked))
-        key.SetValue("subject_tag", SubjectPrefix.Text)
-        key.SetValue("spam_level_stars", Int(SpamLevelStarsCheckbox.Checked))
-        key.SetValue("spam_level_char", SpamLevelChar.Text)
+        RegKey.SetValue("rewrite_subject", Int(RewriteSubjectCheckbox.Checked))
+        RegKey.SetValue("subject_tag", SubjectPrefix.Text)
+        RegKey.SetValue("spam_level_stars", Int(SpamLevelStarsCheckbox.Checked))
+        RegKey.SetValue("spam_level_char", SpamLevelChar.Text)
 
         If UserJunkCheckbox.Checked Then
             tmpInt = Convert.ToInt32(UserJunkThreshold.Value)
         Else
             tmpInt = 0
         End If
-        key.SetValue("move_to_user", tmpInt)
+        RegKey.SetValue("move_to_user", tmpInt)
 
         If SystemJunkCheckbox.Checked Then
             tmpInt = Convert.ToInt32(SystemJunkThreshold.Value)
-            key.SetValue("move_to_system", tmpInt)
+            RegKey.SetValue("move_to_system", tmpInt)
         Else
-            key.DeleteValue("move_to_system", False)
+            RegKey.DeleteValue("move_to_system", False)
         End If
         ' The folder name is saved even when system junk is off, so it is kept for the next time
         ' it is turned on.
         RegKey.SetValue("system_junk_folder", SystemJunkFolder)
-        key = Nothing
 
 
     End Sub
@@ -1156,7 +1142,7 @@ Public Class ConfigForm
     End Sub
 
 
-    Private Sub SpamLevelStarsChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles SpamLevelChar.Leave
+    Private Sub SpamLevelChar_Leave(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles SpamLevelChar.Leave
         ' Refocusing keeps the user in the box until a spam level character is entered.
         If SpamLevelChar.Text.Length = 0 Then
             MsgBox("Please enter a Spam level character", MsgBoxStyle.OKOnly, "Error")
