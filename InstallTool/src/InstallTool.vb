@@ -392,11 +392,6 @@ Module InstallTool
     Private Sub InitPerfs()
 
         Dim dataList As System.Diagnostics.CounterCreationDataCollection
-        Dim data As System.Diagnostics.CounterCreationData
-        Dim data2 As System.Diagnostics.CounterCreationData
-        Dim data3 As System.Diagnostics.CounterCreationData
-        Dim data4 As System.Diagnostics.CounterCreationData
-        Dim data5 As System.Diagnostics.CounterCreationData
         Dim msg As String
 
         Try
@@ -409,20 +404,15 @@ Module InstallTool
                 'category does not exist - nothing to delete
             End Try
 
-            data5 = New System.Diagnostics.CounterCreationData("Mails Processed", "This counter tracks the total number of mails processed by SpamAssassin Enterprise.", Diagnostics.PerformanceCounterType.NumberOfItems32)
-            dataList.Add(data5)
+            dataList.Add(New System.Diagnostics.CounterCreationData("Mails Processed", "This counter tracks the total number of mails processed by SpamAssassin Enterprise.", Diagnostics.PerformanceCounterType.NumberOfItems32))
 
-            data4 = New System.Diagnostics.CounterCreationData("Spam Found", "This counter tracks the total number of spam found by SpamAssassin Enterprise.", Diagnostics.PerformanceCounterType.NumberOfItems32)
-            dataList.Add(data4)
+            dataList.Add(New System.Diagnostics.CounterCreationData("Spam Found", "This counter tracks the total number of spam found by SpamAssassin Enterprise.", Diagnostics.PerformanceCounterType.NumberOfItems32))
 
-            data = New System.Diagnostics.CounterCreationData("Subjects Changed", "This counter tracks the total number of subjects changed by SpamAssassin Enterprise.", Diagnostics.PerformanceCounterType.NumberOfItems32)
-            dataList.Add(data)
+            dataList.Add(New System.Diagnostics.CounterCreationData("Subjects Changed", "This counter tracks the total number of subjects changed by SpamAssassin Enterprise.", Diagnostics.PerformanceCounterType.NumberOfItems32))
 
-            data2 = New System.Diagnostics.CounterCreationData("Moved to System Junk Folder", "This counter tracks the total number of mails moved to the System Junk Folder", Diagnostics.PerformanceCounterType.NumberOfItems32)
-            dataList.Add(data2)
+            dataList.Add(New System.Diagnostics.CounterCreationData("Moved to System Junk Folder", "This counter tracks the total number of mails moved to the System Junk Folder", Diagnostics.PerformanceCounterType.NumberOfItems32))
 
-            data3 = New System.Diagnostics.CounterCreationData("Moved to User Junk Folder", "This counter tracks the total number of mails moved to users junk folders", Diagnostics.PerformanceCounterType.NumberOfItems32)
-            dataList.Add(data3)
+            dataList.Add(New System.Diagnostics.CounterCreationData("Moved to User Junk Folder", "This counter tracks the total number of mails moved to users junk folders", Diagnostics.PerformanceCounterType.NumberOfItems32))
 
 
             System.Diagnostics.PerformanceCounterCategory.Create("SpamKiller ESB", "Statistics fro SpamAssassin Enterprise", dataList)
@@ -437,23 +427,23 @@ Module InstallTool
 
     Private Sub CreateGroup()
         Dim msg As String
-        Dim ground As Object
+        Dim usersContainer As Object
         Dim group As Object
         Dim rootDSE As Object = GetObject("LDAP://RootDSE")
 
-        ground = GetObject("LDAP://CN=Users," & rootDSE.Get("defaultNamingContext"))
+        usersContainer = GetObject("LDAP://CN=Users," & rootDSE.Get("defaultNamingContext"))
         ' Renaming keeps the old group's members. sAMAccountName is changed first, then MoveHere
         ' within the same container renames the CN.
         If (Upgrade) Then
             'Change name of group
             Try
-                group = ground.GetObject("group", "CN=SpamAssassin Users")
+                group = usersContainer.GetObject("group", "CN=SpamAssassin Users")
                 With group
                     'changes name attribute
                     .SAMAccountName = "SpamKiller Users"
                     .SetInfo()
                     'changes object's RDN and DN
-                    ground.MoveHere(.ADsPath, "CN=SpamKiller Users")
+                    usersContainer.MoveHere(.ADsPath, "CN=SpamKiller Users")
                 End With
                 msg = "Old users migrated to new group"
                 Log(msg)
@@ -465,7 +455,7 @@ Module InstallTool
             Try
                 ' Creates a domain-local security group in CN=Users. If the group already exists,
                 ' the error is only logged.
-                group = ground.Create("group", "CN=SpamKiller Users")
+                group = usersContainer.Create("group", "CN=SpamKiller Users")
                 With group
                     .sAMAccountName = "SpamKiller Users"
                     .GroupType = ActiveDs.ADS_GROUP_TYPE_ENUM.ADS_GROUP_TYPE_DOMAIN_LOCAL_GROUP Or ActiveDs.ADS_GROUP_TYPE_ENUM.ADS_GROUP_TYPE_SECURITY_ENABLED
@@ -802,14 +792,14 @@ Module InstallTool
         Dim msg As String
 
         Try
-            oStorage.Open(CStr(Environ("COMPUTERNAME")))
+            oStorage.Open(Environ("COMPUTERNAME"))
         Catch
             If Silent = False Then
                 Dim machine = InputBox("If you are running a cluster setup, please enter the machine name of the main node:", "Possible cluster setup detected")
                 oStorage.Open(machine)
                 RegKey.SetValue("ADServer", machine)
             Else
-                oStorage.Open(CStr(RegKey.GetValue("ADServer")), CStr(Environ("COMPUTERNAME")))
+                oStorage.Open(CStr(RegKey.GetValue("ADServer")), Environ("COMPUTERNAME"))
             End If
         End Try
 

@@ -49,13 +49,13 @@ Public Class UserPasswordForm
             user = UsernameText.Text
             pass = PasswordText.Text
 
-            Dim iADs As Object, sTmp As Object
+            Dim iADs As Object
             iADs = GetObject("WinNT:")
 
-            Dim disposalTime As Integer = 0
+            Dim authenticationFlags As Integer = 0
             ' Binding to the WinNT provider with these credentials throws if they are rejected;
             ' the Catch turns any failure into False.
-            sTmp = iADs.opendsobject("WinNT://" & domain, user, pass, disposalTime)
+            iADs.opendsobject("WinNT://" & domain, user, pass, authenticationFlags)
             Log("User verified")
             Return True
         Catch
